@@ -33,7 +33,7 @@ Public Class ExampleSite
 
     Public Sub Dispose() Implements IDisposable.Dispose
         For Each Server As Process In Servers
-            Server.Kill()
+            If Not Server.HasExited Then Server.Kill()
             Server.WaitForExit()
         Next
     End Sub
