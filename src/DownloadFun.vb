@@ -4,7 +4,6 @@ Public Class DownloadFun
 
     '取得檔案的ContentType
     Public Shared Function GetContentType(ByVal parFullPath As String) As String
-        Dim FileName As String = System.IO.Path.GetFileName(parFullPath)
         Dim FileExtension As String = System.IO.Path.GetExtension(parFullPath)
 
         Dim ContentType As String = ""
